@@ -408,7 +408,7 @@ Public Class MainForm
         Dim html As String = System.Text.Encoding.UTF8.GetString(content)
 
         WebBrowser1.Navigate(StringResources.GetString82())
-        WebBrowser1.Document.Write(html)
+        WebBrowser1.DocumentText = html
 
     End Sub
 
