@@ -331,7 +331,7 @@ namespace SmartSort
         {
             // Removes only the patches made under this plugin's Harmony id. The null check covers
             // an Awake that never reached patch creation.
-            _harmony?.UnpatchSelf();
+            _harmony?.UnpatchAll(PluginGuid);
         }
     }
 }

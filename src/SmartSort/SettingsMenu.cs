@@ -156,6 +156,12 @@ namespace SmartSort
 
         public static bool IsOpen => _isOpen;
 
+        /// <summary>Closes the window, as its close button does.</summary>
+        public static void Close()
+        {
+            _isOpen = false;
+        }
+
         /// <summary>
         /// The same three-part check Draw uses: the inventory instance exists and its backdrop
         /// object is active in the hierarchy.
