@@ -182,8 +182,8 @@ namespace SmartSort
             InventoryItem.ItemType needed = resource.compatibleItem;
             // Only these three tool kinds are handled; any other compatible item type leaves the
             // selection alone.
-            if (needed != InventoryItem.ItemType.AXE && needed != InventoryItem.ItemType.PICKAXE
-                && needed != InventoryItem.ItemType.SAW)
+            if (needed != InventoryItem.ItemType.Axe && needed != InventoryItem.ItemType.Pickaxe
+                && needed != InventoryItem.ItemType.Saw)
                 return;
 
             Hotbar hotbar = Hotbar.Instance;

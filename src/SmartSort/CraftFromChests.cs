@@ -240,7 +240,7 @@ namespace SmartSort
             for (int i = 0; i < ui.cells.Count; i++)
             {
                 InventoryCell cell = ui.cells[i];
-                if (cell == null || cell.cellType != InventoryCell.CellType.Inventory || cell.currentItem == null)
+                if (cell == null || cell.cellType != InventoryCell.CellType.Storage || cell.currentItem == null)
                 {
                     continue;
                 }
@@ -295,7 +295,7 @@ namespace SmartSort
                 for (int i = 0; i < ui.cells.Count && consumed < needed; i++)
                 {
                     InventoryCell cell = ui.cells[i];
-                    if (cell == null || cell.cellType != InventoryCell.CellType.Inventory || cell.currentItem == null)
+                    if (cell == null || cell.cellType != InventoryCell.CellType.Storage || cell.currentItem == null)
                     {
                         continue;
                     }

@@ -45,6 +45,17 @@ namespace SmartSort
         /// </summary>
         internal static ConfigEntry<HotbarSlotCategory>[] SlotPriorities { get; private set; }
 
+        /// <summary>Comma-separated keys of the locked slots, as SlotLock writes them.</summary>
+        internal static ConfigEntry<string> LockedSlots { get; private set; }
+        internal static ConfigEntry<KeyCode> LockSlotKey { get; private set; }
+        internal static ConfigEntry<bool> AutoEquipBestArmor { get; private set; }
+        internal static ConfigEntry<bool> AutoEquipBestTool { get; private set; }
+        internal static ConfigEntry<float> AutoToolReturnDelay { get; private set; }
+        internal static ConfigEntry<bool> QuickEatEnabled { get; private set; }
+        internal static ConfigEntry<KeyCode> QuickEatKey { get; private set; }
+        internal static ConfigEntry<bool> CraftFromChests { get; private set; }
+        internal static ConfigEntry<float> QuickStackRadius { get; private set; }
+
         private Harmony _harmony;
 
         private void Awake()
@@ -122,6 +133,60 @@ namespace SmartSort
                     $"Priority #{i + 1} item type for the itembar (compacts automatically if missing).");
             }
 
+            LockedSlots = Config.Bind(
+                "SlotLock",
+                "LockedSlots",
+                string.Empty,
+                "Locked slots, comma-separated (c = inventory cell, a = armor cell, then its index).");
+
+            LockSlotKey = Config.Bind(
+                "SlotLock",
+                "LockSlotKey",
+                KeyCode.L,
+                "Hotkey to lock or unlock the hovered inventory slot.");
+
+            AutoEquipBestArmor = Config.Bind(
+                "AutoEquip",
+                "AutoEquipBestArmor",
+                true,
+                "If true, puts on the best armour after an armour pickup or craft (keeps a full set bonus).");
+
+            AutoEquipBestTool = Config.Bind(
+                "AutoEquip",
+                "AutoEquipBestTool",
+                true,
+                "If true, selects the best itembar tool while you hit a resource, then switches back.");
+
+            AutoToolReturnDelay = Config.Bind(
+                "AutoEquip",
+                "AutoToolReturnDelay",
+                1.5f,
+                "Seconds after the last resource hit before switching back to the earlier slot.");
+
+            QuickEatEnabled = Config.Bind(
+                "QuickEat",
+                "QuickEatEnabled",
+                true,
+                "If true, the quick eat key eats the best itembar food and returns to the slot held before.");
+
+            QuickEatKey = Config.Bind(
+                "QuickEat",
+                "QuickEatKey",
+                KeyCode.H,
+                "Hotkey to quick eat.");
+
+            CraftFromChests = Config.Bind(
+                "Chests",
+                "CraftFromChests",
+                true,
+                "If true, crafting also uses materials from closed chests nearby.");
+
+            QuickStackRadius = Config.Bind(
+                "Chests",
+                "QuickStackRadius",
+                12f,
+                "How near, in metres, a chest must be to be used.");
+
             // Patches every Harmony-annotated class in this assembly under the plugin GUID.
             // OnDestroy uses the same instance to remove them.
             _harmony = new Harmony(PluginGuid);
@@ -131,10 +196,13 @@ namespace SmartSort
 
         private void Update()
         {
-            // These two calls run every frame before the chat check, so they keep working while
+            // These calls run every frame before the chat check, so they keep working while
             // the player types.
             Patches.DirectSwapPatch.OnUpdate();
             SettingsMenu.MaintainCursor();
+            AutoEquip.OnUpdate();
+            QuickEat.OnUpdate();
+            SlotLock.OnUpdate();
 
             // While chat is being typed in, keystrokes are text, so the settings, sort and drop
             // keys are all ignored.
@@ -157,6 +225,8 @@ namespace SmartSort
         private void OnGUI()
         {
             SettingsMenu.Draw();
+            SlotLock.Draw();
+            Toast.Draw();
         }
 
         /// <summary>

@@ -187,7 +187,7 @@ namespace SmartSort
                     continue;
                 }
                 // An item qualifies when either its type or its tag is Eat.
-                if (item.type != InventoryItem.ItemType.Eat && item.tag != InventoryItem.ItemTag.Eat)
+                if (item.type != InventoryItem.ItemType.Food && item.tag != InventoryItem.ItemTag.Food)
                 {
                     continue;
                 }

@@ -96,9 +96,8 @@ namespace SmartSort
         }
 
         /// <summary>
-        /// Toggles only on the key press, with the inventory open, no text field active, and an
-        /// Inventory-type cell hovered. Armor keys are therefore never created here, though
-        /// IsLocked and Draw honour any found in config.
+        /// Toggles only on the key press, with the inventory open, no text field active, and a
+        /// storage cell (backpack, hotbar or armour) hovered.
         /// </summary>
         public static void OnUpdate()
         {
@@ -110,7 +109,7 @@ namespace SmartSort
             {
                 return;
             }
-            if (Hovered.cellType != InventoryCell.CellType.Inventory)
+            if (Hovered.cellType != InventoryCell.CellType.Storage)
             {
                 return;
             }

@@ -8,7 +8,7 @@ using UnityEngine.EventSystems;
 
 public class InventoryItem : ScriptableObject
 {
-    public enum ItemType { Item, Sword, Bow, Pickaxe, Axe, Food, Shield, Shovel }
+    public enum ItemType { Item, Sword, Bow, Pickaxe, Axe, Food, Shield, Shovel, Saw }
     public enum ItemTag { None, Food, Helmet, Chestplate, Pants, Boots }
 
     public int id;
@@ -24,9 +24,41 @@ public class InventoryItem : ScriptableObject
     public int attackDamage;
     public int resourceDamage;
     public int armor;
+    /// <summary>What crafting one takes; the first requirement is the item's material.</summary>
+    public CraftRequirement[] requirements = new CraftRequirement[0];
+    public int craftAmount = 1;
+
+    public class CraftRequirement
+    {
+        public InventoryItem item;
+        public int amount;
+    }
 
     /// <summary>The same kind of item.</summary>
     public bool Compare(InventoryItem other) => other != null && other.id == id;
+
+    public bool IsArmour() => tag == ItemTag.Helmet || tag == ItemTag.Chestplate || tag == ItemTag.Pants || tag == ItemTag.Boots;
+
+    /// <summary>Becomes a stack of amount of the given item.</summary>
+    public void Copy(InventoryItem item, int amount)
+    {
+        name = item.name;
+        id = item.id;
+        max = item.max;
+        stackable = item.stackable;
+        type = item.type;
+        tag = item.tag;
+        tier = item.tier;
+        rarity = item.rarity;
+        heal = item.heal;
+        hunger = item.hunger;
+        attackDamage = item.attackDamage;
+        resourceDamage = item.resourceDamage;
+        armor = item.armor;
+        requirements = item.requirements;
+        craftAmount = item.craftAmount;
+        this.amount = amount;
+    }
 }
 
 public class InventoryCell : MonoBehaviour
@@ -122,8 +154,47 @@ public class InventoryUI : MonoBehaviour
     public Transform inventoryParent;
     public GameObject backDrop;
     public InventoryItem currentMouseItem;
+    public CraftingUI CraftingUi;
 
     private void Awake() => Instance = this;
+
+    /// <summary>The player's cells hold every requirement.</summary>
+    [MethodImpl(MethodImplOptions.NoInlining)]
+    public bool IsCraftable(InventoryItem item)
+    {
+        foreach (var req in item.requirements)
+        {
+            int have = 0;
+            foreach (var cell in cells)
+                if (cell.currentItem != null && cell.currentItem.id == req.item.id) have += cell.currentItem.amount;
+            if (have < req.amount) return false;
+        }
+        return true;
+    }
+
+    /// <summary>Takes the requirements from the player's cells and adds the crafted stack.</summary>
+    [MethodImpl(MethodImplOptions.NoInlining)]
+    public void CraftItem(InventoryItem item)
+    {
+        if (!IsCraftable(item)) return;
+        foreach (var req in item.requirements)
+        {
+            int needed = req.amount;
+            foreach (var cell in cells)
+            {
+                if (needed == 0 || cell.currentItem == null || cell.currentItem.id != req.item.id) continue;
+                int take = Mathf.Min(needed, cell.currentItem.amount);
+                cell.currentItem.amount -= take;
+                needed -= take;
+                if (cell.currentItem.amount == 0) cell.currentItem = null;
+            }
+        }
+        InventoryItem crafted = ScriptableObject.CreateInstance<InventoryItem>();
+        crafted.Copy(item, item.craftAmount);
+        int left = AddItemToInventory(crafted);
+        if (left > 0) ClientSend.DropItem(item.id, left);
+        CraftingUi?.UpdateCraftables();
+    }
 
     public bool HoldingItem() => currentMouseItem != null;
 
@@ -136,8 +207,13 @@ public class InventoryUI : MonoBehaviour
     /// <summary>Shows the item on the pointer; the host prints it itself.</summary>
     private void UpdateMouseSprite() { }
 
-    /// <summary>Opens or closes the inventory window.</summary>
-    public void ToggleInventory() => backDrop.SetActive(!backDrop.activeSelf);
+    /// <summary>Opens or closes the inventory window; the cursor is free while it is open.</summary>
+    public void ToggleInventory()
+    {
+        backDrop.SetActive(!backDrop.activeSelf);
+        Cursor.visible = backDrop.activeSelf;
+        Cursor.lockState = backDrop.activeSelf ? CursorLockMode.None : CursorLockMode.Locked;
+    }
 
     /// <summary>Places the held item in the cell: into an empty cell, onto its stack, or swapped with what it holds.</summary>
     [MethodImpl(MethodImplOptions.NoInlining)]
@@ -183,19 +259,20 @@ public class InventoryUI : MonoBehaviour
             cell.currentItem.amount += move;
             item.amount -= move;
         }
-        if (item.amount > 0)
+        int left = item.amount;
+        if (left > 0)
         {
             foreach (var cell in cells)
             {
                 if (cell.currentItem != null) continue;
                 cell.currentItem = item;
-                item = null;
+                left = 0;
                 break;
             }
         }
         UpdateAllCells();
         if (Hotbar.Instance != null) Hotbar.Instance.UpdateHotbar();
-        return item == null ? 0 : item.amount;
+        return left;
     }
 }
 
@@ -203,8 +280,9 @@ public class Hotbar : MonoBehaviour
 {
     public static Hotbar Instance;
 
-    /// <summary>The inventory cells that back the hotbar.</summary>
+    /// <summary>The inventory cells that back the hotbar, and the cells that show it on the HUD.</summary>
     public InventoryCell[] cells = new InventoryCell[0];
+    public InventoryCell[] hudCells = new InventoryCell[0];
     public int currentActive;
     public InventoryItem currentItem;
 
@@ -222,7 +300,11 @@ public class Hotbar : MonoBehaviour
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
-    public void UpdateHotbar() => currentItem = cells.Length > 0 ? cells[currentActive].currentItem : null;
+    public void UpdateHotbar()
+    {
+        for (int i = 0; i < hudCells.Length && i < cells.Length; i++) hudCells[i].currentItem = cells[i].currentItem;
+        currentItem = cells.Length > 0 ? cells[currentActive].currentItem : null;
+    }
 }
 
 public class ItemManager : MonoBehaviour
@@ -231,4 +313,39 @@ public class ItemManager : MonoBehaviour
     public Dictionary<int, InventoryItem> allItems = new Dictionary<int, InventoryItem>();
 
     private void Awake() => Instance = this;
+}
+
+/// <summary>The crafting window: which of its recipes can be made now.</summary>
+public class CraftingUI : MonoBehaviour
+{
+    public List<InventoryItem> recipes = new List<InventoryItem>();
+    public List<string> craftable = new List<string>();
+
+    public void UpdateCraftables()
+    {
+        craftable.Clear();
+        foreach (var recipe in recipes)
+            if (InventoryUI.Instance.IsCraftable(recipe)) craftable.Add(recipe.name);
+    }
+}
+
+public class Chest : MonoBehaviour
+{
+    public int id;
+    public InventoryItem[] cells = new InventoryItem[0];
+    public int chestSize;
+    /// <summary>Another player has it open.</summary>
+    public bool inUse;
+}
+
+public class ChestManager : MonoBehaviour
+{
+    public static ChestManager Instance;
+    public Dictionary<int, Chest> chests = new Dictionary<int, Chest>();
+    /// <summary>The chests this player has open.</summary>
+    public HashSet<int> openChests = new HashSet<int>();
+
+    private void Awake() => Instance = this;
+
+    public bool IsChestOpen(int chestId) => openChests.Contains(chestId);
 }

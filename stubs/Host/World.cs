@@ -26,8 +26,12 @@ public class World
 
     /// <summary>
     /// World lines: "item Name key=value ..." defines an item (type, tag, heal, hunger, attack,
-    /// resource, armor, tier, rarity, max, stackable); "cellname Name [amount]" puts it in a cell
-    /// (hotbar0-6, backpack0-11, armor0-3). Underscores in names stand for spaces.
+    /// resource, armor, tier, rarity, max, craft, recipe=Material:2+Other:1); "cellname Name
+    /// [amount]" puts it in a cell (hotbar0-6, backpack0-11, armor0-3); "status hp=N hunger=N";
+    /// "recipe Name" lists it in the crafting window; "resource Name tool=Pickaxe tier=N at=x,y,z"
+    /// and "mob Name at=x,y,z" put something to hit in the world (the player stands at 0,0,0 and
+    /// looks along z from 0,1.6,0); "chest ID at=x,y,z [open] [inuse] Name:amount ..." places a
+    /// chest. Underscores in names stand for spaces.
     /// </summary>
     public static World Load(string text, string configPath)
     {
@@ -42,6 +46,10 @@ public class World
         {
             string[] words = line.Split(' ');
             if (words[0] == "item") world.Define(words);
+            else if (words[0] == "status") foreach (var pair in Pairs(words)) typeof(PlayerStatus).GetField(pair[0]).SetValue(PlayerStatus.Instance, float.Parse(pair[1], CultureInfo.InvariantCulture));
+            else if (words[0] == "recipe") world.Ui.CraftingUi.recipes.Add(world.Item(words[1]));
+            else if (words[0] == "resource" || words[0] == "mob") world.AddHitable(words);
+            else if (words[0] == "chest") world.AddChest(words);
             else
             {
                 InventoryItem item = UnityEngine.Object.Instantiate(world.Items[words[1].Replace('_', ' ')]);
@@ -50,6 +58,7 @@ public class World
             }
         }
         Hotbar.Instance.UpdateHotbar();
+        world.Ui.CraftingUi.UpdateCraftables();
         world.LoadPlugin();
         return world;
     }
@@ -58,17 +67,73 @@ public class World
     {
         Game = new GameObject("Game");
         Ui = Game.AddComponent<InventoryUI>();
-        foreach (var type in new[] { typeof(Hotbar), typeof(ItemManager), typeof(ChatBox), typeof(OtherInput), typeof(UseInventory), typeof(BuildManager), typeof(PlayerStatus), typeof(UiSfx) })
+        foreach (var type in new[] { typeof(Hotbar), typeof(ItemManager), typeof(ChatBox), typeof(OtherInput), typeof(UseInventory), typeof(BuildManager), typeof(PlayerStatus), typeof(UiSfx), typeof(Map), typeof(ChestManager) })
             AddComponent(Game, type);
+        Ui.CraftingUi = Game.AddComponent<CraftingUI>();
+        GameObject player = new GameObject("Player");
+        player.AddComponent<Collider>().size = new Vector3(1f, 2f, 1f);
+        GameObject cam = Child(player.transform, "Camera");
+        cam.AddComponent<Camera>();
+        cam.transform.position = new Vector3(0f, 1.6f, 0f);
+        player.AddComponent<PlayerMovement>().playerCam = cam.transform;
         Ui.backDrop = Child(Game.transform, "Inventory");
         Ui.backDrop.SetActive(false);
         Ui.hotkeysTransform = Child(Ui.backDrop.transform, "Hotkeys").transform;
         Ui.inventoryParent = Child(Ui.backDrop.transform, "Backpack").transform;
         Transform armor = Child(Ui.backDrop.transform, "Armor").transform;
-        Hotbar.Instance.cells = Enumerable.Range(0, 7).Select(i => AddCell(Ui.hotkeysTransform, "hotbar" + i)).ToArray();
-        Ui.cells = Hotbar.Instance.cells.Concat(Enumerable.Range(0, 12).Select(i => AddCell(Ui.inventoryParent, "backpack" + i))).ToList();
+        Transform hud = Child(Game.transform, "Hud").transform;
+        Hotbar.Instance.cells = Enumerable.Range(0, 7).Select(i => AddCell(Ui.hotkeysTransform, "hotbar" + i, 600 + 70 * i, 300)).ToArray();
+        Ui.cells = Hotbar.Instance.cells.Concat(Enumerable.Range(0, 12).Select(i => AddCell(Ui.inventoryParent, "backpack" + i, 600 + 70 * (i % 6), 400 + 70 * (i / 6)))).ToList();
         var tags = new[] { InventoryItem.ItemTag.Helmet, InventoryItem.ItemTag.Chestplate, InventoryItem.ItemTag.Pants, InventoryItem.ItemTag.Boots };
-        Ui.armorCells = tags.Select((tag, i) => AddCell(armor, "armor" + i, tag)).ToArray();
+        Ui.armorCells = tags.Select((tag, i) => AddCell(armor, "armor" + i, 450, 610 - 70 * i, tag)).ToArray();
+        Hotbar.Instance.hudCells = Enumerable.Range(0, 7).Select(i => AddCell(hud, "hud" + i, 700 + 70 * i, 40)).ToArray();
+    }
+
+    private InventoryItem Item(string name) => Items[name.Replace('_', ' ')];
+
+    private static IEnumerable<string[]> Pairs(string[] words) => words.Skip(1).Where(w => w.Contains("=")).Select(w => w.Split('='));
+
+    private static Vector3 At(string[] words)
+    {
+        float[] xyz = Pairs(words).First(p => p[0] == "at")[1].Split(',').Select(v => float.Parse(v, CultureInfo.InvariantCulture)).ToArray();
+        return new Vector3(xyz[0], xyz[1], xyz[2]);
+    }
+
+    private void AddHitable(string[] words)
+    {
+        var go = new GameObject(words[1].Replace('_', ' '));
+        go.transform.position = At(words);
+        go.AddComponent<Collider>().size = new Vector3(2f, 4f, 2f);
+        if (words[0] == "mob")
+        {
+            go.AddComponent<HitableMob>();
+            return;
+        }
+        var resource = go.AddComponent<HitableResource>();
+        foreach (var pair in Pairs(words))
+        {
+            if (pair[0] == "tool") resource.compatibleItem = (InventoryItem.ItemType)Enum.Parse(typeof(InventoryItem.ItemType), pair[1], true);
+            if (pair[0] == "tier") resource.minTier = int.Parse(pair[1]);
+        }
+    }
+
+    private void AddChest(string[] words)
+    {
+        var go = new GameObject("Chest " + words[1]);
+        go.transform.position = At(words);
+        Chest chest = go.AddComponent<Chest>();
+        chest.id = int.Parse(words[1]);
+        chest.cells = new InventoryItem[8];
+        chest.chestSize = chest.cells.Length;
+        chest.inUse = words.Contains("inuse");
+        if (words.Contains("open")) ChestManager.Instance.openChests.Add(chest.id);
+        int cell = 0;
+        foreach (var stack in words.Skip(2).Where(w => w.Contains(":")).Select(w => w.Split(':')))
+        {
+            chest.cells[cell] = UnityEngine.Object.Instantiate(Item(stack[0]));
+            chest.cells[cell++].amount = int.Parse(stack[1]);
+        }
+        ChestManager.Instance.chests[chest.id] = chest;
     }
 
     private static GameObject Child(Transform parent, string name)
@@ -78,9 +143,14 @@ public class World
         return go;
     }
 
-    private InventoryCell AddCell(Transform parent, string name, params InventoryItem.ItemTag[] tags)
+    /// <summary>A 60 px cell centred at x, y on the screen (y from the bottom).</summary>
+    private InventoryCell AddCell(Transform parent, string name, float x, float y, params InventoryItem.ItemTag[] tags)
     {
-        InventoryCell cell = Child(parent, name).AddComponent<InventoryCell>();
+        var go = new GameObject(name, typeof(RectTransform));
+        go.transform.SetParent(parent);
+        go.transform.position = new Vector3(x, y, 0f);
+        ((RectTransform)go.transform).sizeDelta = new Vector2(60f, 60f);
+        InventoryCell cell = go.AddComponent<InventoryCell>();
         cell.tags = tags;
         return Cells[name] = cell;
     }
@@ -108,6 +178,10 @@ public class World
                 case "tier": item.tier = int.Parse(value); break;
                 case "rarity": item.rarity = int.Parse(value); break;
                 case "max": item.max = int.Parse(value); item.stackable = item.max > 1; break;
+                case "craft": item.craftAmount = int.Parse(value); break;
+                case "recipe":
+                    item.requirements = value.Split('+').Select(r => r.Split(':')).Select(r => new InventoryItem.CraftRequirement { item = Item(r[0]), amount = int.Parse(r[1]) }).ToArray();
+                    break;
                 default: throw new FormatException("Unknown item field " + pair[0]);
             }
         }
@@ -127,7 +201,7 @@ public class World
     /// Runs one frame. Actions, separated by ";": press KEY..., hold KEY..., release KEY...,
     /// down CELL, rdown CELL (right button), up CELL, enter CELL, exit CELL, click TEXT (a drawn
     /// control), drag TEXT DY, pickup ITEM [AMOUNT], inventory, chat on|off, hub, scroll DY,
-    /// mouse 0|1, wait SECONDS.
+    /// mouse 0|1, wait SECONDS, craft ITEM (from the crafting window).
     /// </summary>
     public void Frame(string line)
     {
@@ -165,6 +239,7 @@ public class World
                     pointer.Add(() => Ui.AddItemToInventory(item));
                     break;
                 case "inventory": pointer.Add(() => Ui.ToggleInventory()); break;
+                case "craft": pointer.Add(() => Ui.CraftItem(Item(arg))); break;
                 case "chat": ChatBox.Instance.typing = arg == "on"; break;
                 case "hub": MuckModsShared.KeybindHub.IsOpen = true; break;
                 case "scroll": scroll = float.Parse(arg, CultureInfo.InvariantCulture); break;
@@ -217,14 +292,26 @@ public class World
 
     private static string Show(InventoryItem item) => item == null ? "-" : item.amount > 1 ? $"{item.name} x{item.amount}" : item.name;
 
+    /// <summary>The cell as shown, marked when a padlock's outline was drawn over it.</summary>
+    private static string Show(InventoryCell cell)
+    {
+        var rt = (RectTransform)cell.transform;
+        float left = rt.position.x - rt.sizeDelta.x / 2f, top = Screen.height - rt.position.y - rt.sizeDelta.y / 2f;
+        bool locked = GUI.Drawn.Any(c => c.kind == "Texture" && c.rect.height == 1f && c.rect.x == left && c.rect.y == top && c.rect.width == rt.sizeDelta.x);
+        return (locked ? "[locked] " : "") + Show(cell.currentItem);
+    }
+
     /// <summary>What changed since the last call: cells, log lines, messages sent, controls drawn.</summary>
     public string Report()
     {
         var lines = new List<string>();
-        string cells = string.Join("\n", new[] { "hotbar", "backpack", "armor" }.Select(row =>
-            $"  {row,-8} " + string.Join(" | ", Cells.Where(c => c.Key.StartsWith(row)).Select(c => Show(c.Value.currentItem))))) +
+        Ui.CraftingUi.UpdateCraftables();
+        string cells = string.Join("\n", new[] { "hotbar", "backpack", "armor", "hud" }.Select(row =>
+            $"  {row,-8} " + string.Join(" | ", Cells.Where(c => c.Key.StartsWith(row)).Select(c => Show(c.Value))))) +
+            string.Concat(ChestManager.Instance.chests.Values.Select(c => $"\n  chest {c.id}  " + string.Join(" | ", c.cells.Select(Show)))) +
             $"\n  pointer  {Show(Ui.currentMouseItem)}   active slot {Hotbar.Instance.currentActive}   inventory {(Ui.backDrop.activeSelf ? "open" : "closed")}" +
-            $"   paused {Game.GetComponent<OtherInput>().paused}   used [{string.Join(", ", UseInventory.Instance.used)}]";
+            $"   paused {Game.GetComponent<OtherInput>().paused}   used [{string.Join(", ", UseInventory.Instance.used)}]" +
+            $"\n  hp {PlayerStatus.Instance.hp:0}/{PlayerStatus.Instance.maxHp:0}   hunger {PlayerStatus.Instance.hunger:0}/{PlayerStatus.Instance.maxHunger:0}   craftable [{string.Join(", ", Ui.CraftingUi.craftable)}]";
         if (cells != _lastCells) lines.Add(_lastCells = cells);
         lines.AddRange(ManualLogSource.Lines.Skip(_logShown).Select(l => "  log: " + l));
         _logShown = ManualLogSource.Lines.Count;

@@ -71,6 +71,14 @@ namespace UnityEngine
         public Transform transform => gameObject.transform;
         public T GetComponent<T>() where T : Component => gameObject.GetComponent<T>();
         public T[] GetComponentsInChildren<T>(bool includeInactive) where T : Component => transform.GetComponentsInChildren<T>(includeInactive);
+
+        /// <summary>The first T on this object or the nearest parent that has one.</summary>
+        public T GetComponentInParent<T>() where T : Component
+        {
+            for (var t = transform; t != null; t = t.parent)
+                if (t.GetComponent<T>() is T found) return found;
+            return null;
+        }
     }
 
     public class Behaviour : Component
@@ -91,10 +99,11 @@ namespace UnityEngine
 
         public Transform transform { get; }
 
-        public GameObject(string name = "GameObject")
+        /// <summary>A RectTransform among the component types makes the object a UI element.</summary>
+        public GameObject(string name = "GameObject", params Type[] components)
         {
             this.name = name;
-            transform = new Transform { gameObject = this };
+            transform = components.Contains(typeof(RectTransform)) ? new RectTransform { gameObject = this } : new Transform { gameObject = this };
         }
 
         public bool activeSelf => _active;
@@ -118,6 +127,9 @@ namespace UnityEngine
         private readonly List<Transform> _children = new List<Transform>();
 
         public Transform parent { get; private set; }
+        /// <summary>Position in the world; for a UI element, in screen pixels from the bottom-left.</summary>
+        public Vector3 position { get; set; }
+        public Vector3 forward { get; set; } = new Vector3(0f, 0f, 1f);
         public int childCount => _children.Count;
         public Transform GetChild(int index) => _children[index];
 
@@ -150,6 +162,79 @@ namespace UnityEngine
             if (!includeInactive && !gameObject.activeInHierarchy) return;
             found.AddRange(gameObject.components.OfType<T>());
             foreach (var child in _children) child.Collect(found, includeInactive);
+        }
+    }
+
+    /// <summary>A UI element's transform: a rect of sizeDelta centred on its position.</summary>
+    public class RectTransform : Transform
+    {
+        public Vector2 sizeDelta { get; set; } = new Vector2(100f, 100f);
+
+        /// <summary>Bottom-left, top-left, top-right, bottom-right.</summary>
+        public void GetWorldCorners(Vector3[] fourCornersArray)
+        {
+            float w = sizeDelta.x / 2f, h = sizeDelta.y / 2f;
+            fourCornersArray[0] = position + new Vector3(-w, -h, 0f);
+            fourCornersArray[1] = position + new Vector3(-w, h, 0f);
+            fourCornersArray[2] = position + new Vector3(w, h, 0f);
+            fourCornersArray[3] = position + new Vector3(w, -h, 0f);
+        }
+    }
+
+    /// <summary>An axis-aligned box of the given size, centred on the object's position.</summary>
+    public class Collider : Component
+    {
+        public bool enabled { get; set; } = true;
+        public Vector3 size { get; set; } = new Vector3(1f, 1f, 1f);
+    }
+
+    public class Camera : Behaviour
+    {
+        /// <summary>The first enabled camera.</summary>
+        public static Camera main => Object.Live.OfType<Camera>().FirstOrDefault(c => c.enabled);
+    }
+
+    public struct Ray
+    {
+        public Vector3 origin, direction;
+        public Ray(Vector3 origin, Vector3 direction) { this.origin = origin; this.direction = direction; }
+    }
+
+    public struct RaycastHit
+    {
+        public Collider collider { get; internal set; }
+        public float distance { get; internal set; }
+    }
+
+    public enum QueryTriggerInteraction { UseGlobal, Ignore, Collide }
+
+    public static class Physics
+    {
+        /// <summary>Fills results with the colliders the ray meets within maxDistance; returns how many.</summary>
+        public static int RaycastNonAlloc(Ray ray, RaycastHit[] results, float maxDistance, int layerMask, QueryTriggerInteraction queryTriggerInteraction)
+        {
+            int count = 0;
+            foreach (var collider in Object.Live.OfType<Collider>())
+            {
+                if (count == results.Length) break;
+                if (!collider.enabled || !collider.gameObject.activeInHierarchy) continue;
+                float near = 0f, far = maxDistance;
+                Vector3 min = collider.transform.position - collider.size * 0.5f, max = collider.transform.position + collider.size * 0.5f;
+                for (int axis = 0; axis < 3 && near <= far; axis++)
+                {
+                    float o = ray.origin[axis], d = ray.direction[axis];
+                    if (Math.Abs(d) < 1e-6f)
+                    {
+                        if (o < min[axis] || o > max[axis]) near = far + 1f;
+                        continue;
+                    }
+                    float t1 = (min[axis] - o) / d, t2 = (max[axis] - o) / d;
+                    near = Math.Max(near, Math.Min(t1, t2));
+                    far = Math.Min(far, Math.Max(t1, t2));
+                }
+                if (near <= far) results[count++] = new RaycastHit { collider = collider, distance = near };
+            }
+            return count;
         }
     }
 
@@ -216,6 +301,18 @@ namespace UnityEngine
         public Vector2(float x, float y) { this.x = x; this.y = y; }
         public static Vector2 operator +(Vector2 a, Vector2 b) => new Vector2(a.x + b.x, a.y + b.y);
         public static Vector2 operator -(Vector2 a, Vector2 b) => new Vector2(a.x - b.x, a.y - b.y);
+    }
+
+    public struct Vector3
+    {
+        public float x, y, z;
+        public Vector3(float x, float y, float z) { this.x = x; this.y = y; this.z = z; }
+        public float this[int axis] => axis == 0 ? x : axis == 1 ? y : z;
+        public static Vector3 operator +(Vector3 a, Vector3 b) => new Vector3(a.x + b.x, a.y + b.y, a.z + b.z);
+        public static Vector3 operator -(Vector3 a, Vector3 b) => new Vector3(a.x - b.x, a.y - b.y, a.z - b.z);
+        public static Vector3 operator *(Vector3 a, float f) => new Vector3(a.x * f, a.y * f, a.z * f);
+        public static float Distance(Vector3 a, Vector3 b) => (float)Math.Sqrt((a.x - b.x) * (a.x - b.x) + (a.y - b.y) * (a.y - b.y) + (a.z - b.z) * (a.z - b.z));
+        public override string ToString() => $"({x:0.#}, {y:0.#}, {z:0.#})";
     }
 
     public struct Color
@@ -323,12 +420,14 @@ namespace UnityEngine
                     Send(behaviour, message);
         }
 
-        /// <summary>Destroys every live object, for a fresh world.</summary>
+        /// <summary>Destroys every live object and locks the cursor, for a fresh world.</summary>
         public static void Reset()
         {
             foreach (var obj in Object.Live.OfType<GameObject>().ToList()) Object.Destroy(obj);
             Object.Live.Clear();
             Scheduled.Clear();
+            Cursor.visible = false;
+            Cursor.lockState = CursorLockMode.Locked;
         }
     }
 }

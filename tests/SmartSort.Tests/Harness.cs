@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using UnityEngine;
 using Xunit;
 
@@ -31,6 +32,8 @@ item Helmet tag=Helmet armor=4
         ConfigFolder = Path.Combine(Path.GetTempPath(), "smartsort-tests", Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(ConfigFolder);
         if (config != null) File.WriteAllText(SavedConfigPath, config.Replace("; ", "\n"));
+        // The plugin reads its slot locks once a process; each test is a new game.
+        typeof(SmartSort.Plugin).Assembly.GetType("SmartSort.SlotLock").GetField("_loaded", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, false);
         World world = World.Load(Items + cells.Replace("; ", "\n"), ConfigFolder);
         world.Frame("");
         return world;
