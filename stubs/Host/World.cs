@@ -292,14 +292,17 @@ public class World
 
     private static string Show(InventoryItem item) => item == null ? "-" : item.amount > 1 ? $"{item.name} x{item.amount}" : item.name;
 
-    /// <summary>The cell as shown, marked when a padlock's outline was drawn over it.</summary>
-    private static string Show(InventoryCell cell)
+    /// <summary>Whether a padlock's outline was drawn over the named cell in the last repaint.</summary>
+    public bool PadlockOver(string cellName)
     {
-        var rt = (RectTransform)cell.transform;
+        var rt = (RectTransform)Cells[cellName].transform;
         float left = rt.position.x - rt.sizeDelta.x / 2f, top = Screen.height - rt.position.y - rt.sizeDelta.y / 2f;
-        bool locked = GUI.Drawn.Any(c => c.kind == "Texture" && c.rect.height == 1f && c.rect.x == left && c.rect.y == top && c.rect.width == rt.sizeDelta.x);
-        return (locked ? "[locked] " : "") + Show(cell.currentItem);
+        return GUI.Drawn.Any(c => c.kind == "Texture" && c.rect.height == 1f && c.rect.x == left && c.rect.y == top && c.rect.width == rt.sizeDelta.x);
     }
+
+    /// <summary>A row of cells (hotbar, backpack, armor, hud): "-" for empty, "Name xN" for a stack, "[locked]" under a padlock.</summary>
+    public string Row(string row) =>
+        string.Join(" | ", Cells.Where(c => c.Key.StartsWith(row)).Select(c => (PadlockOver(c.Key) ? "[locked] " : "") + Show(c.Value.currentItem)));
 
     /// <summary>What changed since the last call: cells, log lines, messages sent, controls drawn.</summary>
     public string Report()
@@ -307,7 +310,7 @@ public class World
         var lines = new List<string>();
         Ui.CraftingUi.UpdateCraftables();
         string cells = string.Join("\n", new[] { "hotbar", "backpack", "armor", "hud" }.Select(row =>
-            $"  {row,-8} " + string.Join(" | ", Cells.Where(c => c.Key.StartsWith(row)).Select(c => Show(c.Value))))) +
+            $"  {row,-8} " + Row(row))) +
             string.Concat(ChestManager.Instance.chests.Values.Select(c => $"\n  chest {c.id}  " + string.Join(" | ", c.cells.Select(Show)))) +
             $"\n  pointer  {Show(Ui.currentMouseItem)}   active slot {Hotbar.Instance.currentActive}   inventory {(Ui.backDrop.activeSelf ? "open" : "closed")}" +
             $"   paused {Game.GetComponent<OtherInput>().paused}   used [{string.Join(", ", UseInventory.Instance.used)}]" +

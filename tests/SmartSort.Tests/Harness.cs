@@ -42,11 +42,6 @@ item Helmet tag=Helmet armor=4
     public static string SavedConfigPath => Path.Combine(ConfigFolder, "com.smartsort.muck.cfg");
     public static string SavedConfig => File.ReadAllText(SavedConfigPath);
 
-    /// <summary>The items in a row of cells (hotbar, backpack, armor), "-" for empty, "Name xN" for stacks.</summary>
-    public static string Row(this World world, string row) =>
-        string.Join(" | ", world.Cells.Where(c => c.Key.StartsWith(row)).Select(c => c.Value.currentItem == null ? "-"
-            : c.Value.currentItem.amount > 1 ? $"{c.Value.currentItem.name} x{c.Value.currentItem.amount}" : c.Value.currentItem.name));
-
     public static bool Drawn(string text) => GUI.Drawn.Any(c => c.text == text);
     public static string[] DrawnTexts() => GUI.Drawn.Select(c => c.text).ToArray();
 

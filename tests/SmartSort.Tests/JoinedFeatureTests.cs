@@ -1,5 +1,4 @@
 using System.Linq;
-using UnityEngine;
 using Xunit;
 using static Harness;
 
@@ -15,37 +14,30 @@ item Steel_Helmet tag=Helmet armor=6
 item Steel_Boots tag=Boots armor=5
 ";
 
-    private static bool PadlockOver(World world, string cell)
-    {
-        var rt = (RectTransform)world.Cells[cell].transform;
-        return GUI.Drawn.Any(c => c.kind == "Texture" && c.rect.height == 1f && c.rect.width == 60f
-            && c.rect.x == rt.position.x - 30f && c.rect.y == Screen.height - rt.position.y - 30f);
-    }
-
     [Fact]
     public void LockKeyOverAHoveredCellLocksAndSavesItThenUnlocksIt()
     {
         World world = Start("backpack2 Wood 5");
         world.Frame("inventory; enter backpack2; press L");
         Assert.Contains("LockedSlots = c9", SavedConfig);
-        Assert.True(PadlockOver(world, "backpack2"));
+        Assert.True(world.PadlockOver("backpack2"));
         Assert.Contains("Slot locked", DrawnTexts());
         world.Frame("press L");
         Assert.Matches(@"LockedSlots = *\r?\n", SavedConfig);
-        Assert.False(PadlockOver(world, "backpack2"));
+        Assert.False(world.PadlockOver("backpack2"));
     }
 
     [Fact]
     public void LockedHotbarCellsShowTheirPadlockOnTheHudWhileTheInventoryIsClosed()
     {
         World world = Start("hotbar1 Wood 5", "[SlotLock]; LockedSlots = c3, c1,,a0");
-        Assert.True(PadlockOver(world, "hud1"));
-        Assert.True(PadlockOver(world, "hud3"));
-        Assert.False(PadlockOver(world, "hud2"));
+        Assert.True(world.PadlockOver("hud1"));
+        Assert.True(world.PadlockOver("hud3"));
+        Assert.False(world.PadlockOver("hud2"));
         world.Frame("inventory");
-        Assert.True(PadlockOver(world, "hotbar1"));
-        Assert.True(PadlockOver(world, "hotbar3"));
-        Assert.True(PadlockOver(world, "armor0"));
+        Assert.True(world.PadlockOver("hotbar1"));
+        Assert.True(world.PadlockOver("hotbar3"));
+        Assert.True(world.PadlockOver("armor0"));
     }
 
     [Fact]
