@@ -130,8 +130,6 @@ namespace UnityEngine
         /// <summary>Position in the world; for a UI element, in screen pixels from the bottom-left.</summary>
         public Vector3 position { get; set; }
         public Vector3 forward { get; set; } = new Vector3(0f, 0f, 1f);
-        public int childCount => _children.Count;
-        public Transform GetChild(int index) => _children[index];
 
         public void SetParent(Transform newParent)
         {
@@ -269,7 +267,6 @@ namespace UnityEngine
         public static bool GetKey(KeyCode key) => Held.Contains(key) || Down.Contains(key);
         public static bool GetKeyUp(KeyCode key) => Up.Contains(key);
         public static bool GetMouseButtonDown(int button) => GetKeyDown(KeyCode.Mouse0 + button);
-        public static bool GetMouseButton(int button) => GetKey(KeyCode.Mouse0 + button);
         public static bool GetMouseButtonUp(int button) => GetKeyUp(KeyCode.Mouse0 + button);
     }
 
@@ -373,7 +370,6 @@ namespace UnityEngine
         }
 
         public void SetPixel(int x, int y, Color color) => _pixels[y * width + x] = color;
-        public Color GetPixel(int x, int y) => _pixels[y * width + x];
         public void SetPixels(Color[] colors) => Array.Copy(colors, _pixels, _pixels.Length);
         public void Apply() { }
     }
