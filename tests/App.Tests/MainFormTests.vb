@@ -157,7 +157,7 @@ Public Class MainFormTests
     End Function
 
     <Fact>
-    Public Sub StartAppliesTheDestinationOrderInTheHostWithProgress()
+    Public Sub StartAppliesTheDestinationOrderInTheHostWithProgressAndReportsAFailedRun()
         Dim form = OpenForm()
         Dim reports = Start(form, "Summary", "Sheet3", "Data 1")
         Assert.Equal({"Summary", "Sheet3", "Data 1"}, HostSheetNames().Take(3))
@@ -165,6 +165,28 @@ Public Class MainFormTests
         Assert.Equal(100, reports.Last().ProgressPercentage)
         Assert.Equal(3, reports.Last().UserState)
         Assert.Equal("Done", Field(Of ProgressForm)(form, "progressForm")._statusLabel.Text)
+
+        ' The workbook is closed before the next run, so the run fails on the worker.
+        Dim host = GetObject(, StringResources.GetString120())
+        Dim workbook = host.ActiveWorkbook
+        Dim caption As String = Nothing
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim box = Application.OpenForms.OfType(Of Form).FirstOrDefault(Function(open) open.Text = StringResources.GetString118())
+                                   If box Is Nothing Then Return
+                                   timer.Stop()
+                                   caption = box.Text
+                                   box.Close()
+                               End Sub
+        host.ActiveWorkbook = Nothing
+        Try
+            timer.Start()
+            Start(form, "Summary", "Sheet3")
+        Finally
+            timer.Stop()
+            host.ActiveWorkbook = workbook
+        End Try
+        Assert.Equal(StringResources.GetString118(), caption)
         form.Close()
     End Sub
 

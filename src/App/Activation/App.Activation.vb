@@ -410,6 +410,7 @@ Namespace App.Activation
                 _application.InputBox(Localization.StringResources.GetString4())
             Else
                 MsgBox(Localization.StringResources.GetString117(), MsgBoxStyle.Exclamation, Localization.StringResources.GetString118())
+                ComObjects.ReleaseComObject(sheet)
                 Exit Sub
             End If
 
@@ -595,7 +596,11 @@ Namespace App.Activation
         Public Function GetTopLevelWindowsByClass(ByVal className As String) As List(Of WindowInfo)
 
             _topClassFilter = className
-            Return GetTopLevelWindows()
+            Try
+                Return GetTopLevelWindows()
+            Finally
+                _topClassFilter = Localization.StringResources.GetString10()
+            End Try
 
         End Function
 
@@ -614,7 +619,11 @@ Namespace App.Activation
         Public Function GetChildWindowsByClass(parent As Integer, className As String) As List(Of WindowInfo)
 
             _childClassFilter = className
-            Return GetChildWindows(parent)
+            Try
+                Return GetChildWindows(parent)
+            Finally
+                _childClassFilter = Localization.StringResources.GetString10()
+            End Try
 
         End Function
 

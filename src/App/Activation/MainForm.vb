@@ -273,9 +273,12 @@ Public Class MainForm
 
     Public Sub OnResetClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim runner As New ComAutomationRunner
-        runner.Start()
-        runner.FillListBox(lbSrc)
-        runner.ReleaseComObjects()
+        Try
+            runner.Start()
+            runner.FillListBox(lbSrc)
+        Finally
+            runner.ReleaseComObjects()
+        End Try
         ' The destination is cleared because the source is refilled from the other application.
         lbDst.Items.Clear()
         Me.UpdateCounts()
@@ -316,6 +319,7 @@ Public Class MainForm
             pattern = StringResources.GetString78()
         End If
 
+        If pattern Is Nothing Then Return StringResources.GetString10()
         match = Regex.Match(value, pattern)
 
         If match.Success Then
@@ -373,7 +377,7 @@ Public Class MainForm
         progressForm.Hide()
         progressForm._statusLabel.Text = StringResources.GetString81()
         If e.[Error] IsNot Nothing Then
-
+            MsgBox(e.[Error].Message, MsgBoxStyle.Exclamation, StringResources.GetString118())
         End If
 
     End Sub
@@ -394,9 +398,12 @@ Public Class MainForm
 
 
         Dim runner As New ComAutomationRunner(bwMain)
-        runner.Start()
-        runner.ProcessSelection(items)
-        runner.ReleaseComObjects()
+        Try
+            runner.Start()
+            runner.ProcessSelection(items)
+        Finally
+            runner.ReleaseComObjects()
+        End Try
     End Sub
 
     Public Sub OnOptionsClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -414,9 +421,12 @@ Public Class MainForm
 
     Public Sub OnShown(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim runner As New ComAutomationRunner
-        runner.Start()
-        runner.FillListBox(lbSrc)
-        runner.ReleaseComObjects()
+        Try
+            runner.Start()
+            runner.FillListBox(lbSrc)
+        Finally
+            runner.ReleaseComObjects()
+        End Try
         Me.UpdateCounts()
     End Sub
 End Class
