@@ -212,9 +212,10 @@ namespace SmartSort
 
             if (bestSlot < 0 || bestSlot == HotbarAccess.GetActive(hotbar))
                 return;
-            // Only switch when the replacement is a real improvement; landing on an equal tool would still count
-            // as having changed the selection and would send the player back afterwards.
-            if (current != null && current.type == needed && best.resourceDamage <= current.resourceDamage)
+            // Only switch when the replacement is a real improvement: it meets the tier that the held tool
+            // misses, or it does more damage. Landing on an equal tool would still count as having changed
+            // the selection and would send the player back afterwards.
+            if (current != null && current.type == needed && best.tier < resource.minTier && best.resourceDamage <= current.resourceDamage)
                 return;
 
             // The return slot is recorded only on the first switch. Example: holding slot 2, hit a

@@ -103,6 +103,10 @@ item Steel_Boots tag=Boots armor=5
         Assert.Equal(5, Hotbar.Instance.currentActive);
         world.Frame("wait 0.6");
         Assert.Equal(6, Hotbar.Instance.currentActive);
+        // A held pickaxe below the rock's tier gives way to one that meets it, even with less damage.
+        world.Frame("press Alpha2");
+        world.Frame("hold Mouse0; wait 0.2");
+        Assert.Equal(5, Hotbar.Instance.currentActive);
     }
 
     [Fact]

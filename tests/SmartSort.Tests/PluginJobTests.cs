@@ -103,7 +103,7 @@ public class PluginJobTests
     [Fact]
     public void ClickOrReleaseOnAnotherStorageCellSwapsOrPlacesDirectly()
     {
-        World world = Start("backpack0 Wood_Sword; backpack1 Steel_Sword");
+        World world = Start("backpack0 Wood_Sword; backpack1 Steel_Sword; backpack6 Wood 50; backpack7 Wood 60");
         world.Frame("inventory");
         world.Frame("down backpack0");
         world.Frame("down backpack1");
@@ -115,6 +115,15 @@ public class PluginJobTests
         world.Frame("up backpack5");
         Assert.StartsWith("Steel Sword | - | - | - | - | Wood Sword", world.Row("backpack"));
         Assert.Null(world.Ui.currentMouseItem);
+
+        // A click on a matching stack merges what fits and keeps the rest held; its release swaps nothing.
+        world.Frame("wait 0.1");
+        world.Frame("down backpack6");
+        world.Frame("up backpack6");
+        world.Frame("down backpack7");
+        world.Frame("up backpack7");
+        Assert.StartsWith("Steel Sword | - | - | - | - | Wood Sword | - | Wood x99 |", world.Row("backpack"));
+        Assert.Equal(11, world.Ui.currentMouseItem.amount);
     }
 
     [Fact]

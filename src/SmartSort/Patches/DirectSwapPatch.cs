@@ -137,10 +137,11 @@ namespace SmartSort.Patches
                 return;
             }
 
-            // Merges into a matching stack that has room. Example: a target of 7 with max 10 and 5
-            // held gives move 3, leaving 10 and 2 still held with the record kept. Holding 2
-            // instead empties the cursor and destroys the held object.
-            if (held.Compare(target) && held.stackable && target.amount < target.max)
+            // Merges into a matching stack, as the game does; a full one takes nothing and is never
+            // swapped. Example: a target of 7 with max 10 and 5 held gives move 3, leaving 10 and 2
+            // still held with the record kept. Holding 2 instead empties the cursor and destroys
+            // the held object.
+            if (held.Compare(target) && held.stackable)
             {
                 int move = Math.Min(target.max - target.amount, held.amount);
                 target.amount += move;
