@@ -307,7 +307,7 @@ Public Class MainForm
     End Sub
 
     Public Shared Function ExtractKey(ByVal value As String) As String
-        Dim pattern As String
+        Dim pattern As String = Nothing
         Dim match As Match
 
         If value Like StringResources.GetString75() Then
