@@ -24,7 +24,7 @@ Public Class MainFormTests
             Assert.Equal({"Sort", "Overview"}, Find(Of TabControl)(form, "tcMainArea").TabPages.Cast(Of TabPage).Select(Function(page) page.Text))
             Assert.Equal(StringResources.GetString65(), Field(Of ToolStripStatusLabel)(form, "statLabel").Text)
             Assert.Null(Field(Of String)(form, "licenseCode"))
-            Assert.Equal("Start", Find(Of Button)(form, "btnUnsort").Text)
+            Assert.Equal("Start", Find(Of Button)(form, "btnStart").Text)
             form.Close()
         Next
     End Sub
@@ -45,7 +45,7 @@ Public Class MainFormTests
                                End Sub
         timer.Start()
         Find(Of TabControl)(form, "tcMainArea").SelectedIndex = 1
-        Find(Of Button)(form, "btnShowReadme").PerformClick()
+        Find(Of Button)(form, "btnMachineKey").PerformClick()
         Assert.Equal(MachineFingerprint.ComputeFingerprint(), shown)
         Assert.Matches("^[0-9A-Z]+(-[0-9A-Z]+){3}$", shown)
         Assert.Equal(shown, copied)
@@ -60,7 +60,7 @@ Public Class MainFormTests
         Assert.Equal("25 items", Find(Of Label)(form, "lblSrcCount").Text)
         Fill(destination, "Sheet1")
         Fill(source)
-        Find(Of Button)(form, "btnSort").PerformClick()
+        Find(Of Button)(form, "btnReload").PerformClick()
         Assert.Equal(HostSheetNames(), Items(source))
         Assert.Empty(destination.Items)
         Assert.Equal("0 items", Find(Of Label)(form, "lblDstCount").Text)
@@ -71,7 +71,7 @@ Public Class MainFormTests
     Public Sub MoveRightAndLeftOneItemOrItsKeyGroupInNaturalOrder()
         Dim form = OpenForm()
         Dim source = Find(Of ListBox)(form, "lbSrc"), destination = Find(Of ListBox)(form, "lbDst")
-        Dim right = Find(Of Button)(form, "btnMoveUp"), left = Find(Of Button)(form, "btnMoveDown")
+        Dim right = Find(Of Button)(form, "btnMoveRight"), left = Find(Of Button)(form, "btnMoveLeft")
         Fill(source, "Sheet10", "Data 1", "Sheet2", "Summary", "Sheet1")
         Fill(destination)
         source.SetSelected(2, True)
@@ -83,7 +83,7 @@ Public Class MainFormTests
         left.PerformClick()
         Assert.Equal({"Sheet10", "Data 1", "Summary", "Sheet1", "Sheet2"}, Items(source))
 
-        Find(Of CheckBox)(form, "cbRemoveGUID").Checked = True
+        Find(Of CheckBox)(form, "cbGroupByKey").Checked = True
         source.ClearSelected()
         source.SetSelected(0, True)
         right.PerformClick()
@@ -101,7 +101,7 @@ Public Class MainFormTests
     Public Sub MoveUpAndDownAsABlockOrAKeyGroupAndNotPastTheEdges()
         Dim form = OpenForm()
         Dim destination = Find(Of ListBox)(form, "lbDst")
-        Dim up = Find(Of Button)(form, "btnMoveForward"), down = Find(Of Button)(form, "btnMoveBack")
+        Dim up = Find(Of Button)(form, "btnMoveUp"), down = Find(Of Button)(form, "btnMoveDown")
         Fill(destination, "A1", "B1", "B2", "C1", "A2")
         destination.SetSelected(2, True)
         destination.SetSelected(3, True)
@@ -118,7 +118,7 @@ Public Class MainFormTests
         down.PerformClick()
         Assert.Equal({"A1", "B1", "B2", "C1", "A2"}, Items(destination))
 
-        Find(Of CheckBox)(form, "cbRemoveGUID").Checked = True
+        Find(Of CheckBox)(form, "cbGroupByKey").Checked = True
         Fill(destination, "B1", "A1", "A2", "C1")
         destination.SetSelected(1, True)
         down.PerformClick()
@@ -135,9 +135,9 @@ Public Class MainFormTests
         Dim form = OpenForm()
         Dim destination = Find(Of ListBox)(form, "lbDst")
         Fill(destination, "Sheet10", "Sheet2", "Data", "Sheet1")
-        Find(Of Button)(form, "btnUnsortALL").PerformClick()
+        Find(Of Button)(form, "btnSortAsc").PerformClick()
         Assert.Equal({"Data", "Sheet1", "Sheet2", "Sheet10"}, Items(destination))
-        Find(Of Button)(form, "btnSortFolder").PerformClick()
+        Find(Of Button)(form, "btnSortDesc").PerformClick()
         Assert.Equal({"Sheet10", "Sheet2", "Sheet1", "Data"}, Items(destination))
         form.Close()
     End Sub
@@ -147,10 +147,10 @@ Public Class MainFormTests
         Dim reports As New List(Of ProgressChangedEventArgs)
         AddHandler Field(Of BackgroundWorker)(form, "bwMain").ProgressChanged, Sub(sender, e) reports.Add(e)
         Fill(Find(Of ListBox)(form, "lbDst"), destinationNames)
-        Dim startButton = Find(Of Button)(form, "btnUnsort")
+        Dim startButton = Find(Of Button)(form, "btnStart")
         startButton.PerformClick()
         Assert.False(startButton.Enabled)
-        Pump(Function() startButton.Enabled AndAlso Find(Of Button)(form, "btnSort").Enabled)
+        Pump(Function() startButton.Enabled AndAlso Find(Of Button)(form, "btnReload").Enabled)
         Assert.True(startButton.Enabled)
         Assert.False(Field(Of ProgressForm)(form, "progressForm").Visible)
         Return reports

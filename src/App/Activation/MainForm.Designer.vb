@@ -5,31 +5,31 @@ Partial Class MainForm
     Inherits System.Windows.Forms.Form
 
     Private components As System.ComponentModel.IContainer
-    Private btnShowReadme As System.Windows.Forms.Button
+    Private btnMachineKey As System.Windows.Forms.Button
     Private WebBrowser1 As System.Windows.Forms.WebBrowser
     Private bwMain As System.ComponentModel.BackgroundWorker
     Private lblSrcCount As System.Windows.Forms.Label
     Private lblDstCount As System.Windows.Forms.Label
-    Private btnSort As System.Windows.Forms.Button
-    Private gbSortFolder As System.Windows.Forms.GroupBox
-    Private btnSortFolder As System.Windows.Forms.Button
+    Private btnReload As System.Windows.Forms.Button
+    Private gbOrder As System.Windows.Forms.GroupBox
+    Private btnSortDesc As System.Windows.Forms.Button
     Private lblSorted As System.Windows.Forms.Label
-    Private btnMoveForward As System.Windows.Forms.Button
-    Private btnMoveBack As System.Windows.Forms.Button
+    Private btnMoveUp As System.Windows.Forms.Button
+    Private btnMoveDown As System.Windows.Forms.Button
     Private lblAll As System.Windows.Forms.Label
-    Private cbRemoveGUID As System.Windows.Forms.CheckBox
-    Private btnUnsortALL As System.Windows.Forms.Button
+    Private cbGroupByKey As System.Windows.Forms.CheckBox
+    Private btnSortAsc As System.Windows.Forms.Button
     Private statLabel As System.Windows.Forms.ToolStripStatusLabel
     Private ssStatusBar As System.Windows.Forms.StatusStrip
-    Private btnUnsort As System.Windows.Forms.Button
-    Private btnMoveDown As System.Windows.Forms.Button
-    Private btnMoveUp As System.Windows.Forms.Button
+    Private btnStart As System.Windows.Forms.Button
+    Private btnMoveLeft As System.Windows.Forms.Button
+    Private btnMoveRight As System.Windows.Forms.Button
     Private tpOverview As System.Windows.Forms.TabPage
     Private lbSrc As System.Windows.Forms.ListBox
     Private lbDst As System.Windows.Forms.ListBox
     Private tpSort As System.Windows.Forms.TabPage
     Private tcMainArea As System.Windows.Forms.TabControl
-    Private btnView As System.Windows.Forms.Button
+    Private btnStressTest As System.Windows.Forms.Button
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso Not components Is Nothing Then
@@ -39,48 +39,48 @@ Partial Class MainForm
     End Sub
 
     Private Sub InitializeComponent()
-        Me.btnView = New System.Windows.Forms.Button()
+        Me.btnStressTest = New System.Windows.Forms.Button()
         Me.tcMainArea = New System.Windows.Forms.TabControl()
         Me.tpSort = New System.Windows.Forms.TabPage()
         Me.lblDstCount = New System.Windows.Forms.Label()
         Me.lblSrcCount = New System.Windows.Forms.Label()
-        Me.btnSort = New System.Windows.Forms.Button()
-        Me.gbSortFolder = New System.Windows.Forms.GroupBox()
-        Me.btnSortFolder = New System.Windows.Forms.Button()
-        Me.btnUnsortALL = New System.Windows.Forms.Button()
-        Me.cbRemoveGUID = New System.Windows.Forms.CheckBox()
+        Me.btnReload = New System.Windows.Forms.Button()
+        Me.gbOrder = New System.Windows.Forms.GroupBox()
+        Me.btnSortDesc = New System.Windows.Forms.Button()
+        Me.btnSortAsc = New System.Windows.Forms.Button()
+        Me.cbGroupByKey = New System.Windows.Forms.CheckBox()
         Me.lblSorted = New System.Windows.Forms.Label()
         Me.lblAll = New System.Windows.Forms.Label()
-        Me.btnMoveBack = New System.Windows.Forms.Button()
-        Me.btnMoveForward = New System.Windows.Forms.Button()
-        Me.btnUnsort = New System.Windows.Forms.Button()
         Me.btnMoveDown = New System.Windows.Forms.Button()
         Me.btnMoveUp = New System.Windows.Forms.Button()
+        Me.btnStart = New System.Windows.Forms.Button()
+        Me.btnMoveLeft = New System.Windows.Forms.Button()
+        Me.btnMoveRight = New System.Windows.Forms.Button()
         Me.lbDst = New System.Windows.Forms.ListBox()
         Me.lbSrc = New System.Windows.Forms.ListBox()
         Me.tpOverview = New System.Windows.Forms.TabPage()
-        Me.btnShowReadme = New System.Windows.Forms.Button()
+        Me.btnMachineKey = New System.Windows.Forms.Button()
         Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
         Me.ssStatusBar = New System.Windows.Forms.StatusStrip()
         Me.statLabel = New System.Windows.Forms.ToolStripStatusLabel()
         Me.bwMain = New System.ComponentModel.BackgroundWorker()
         Me.tcMainArea.SuspendLayout()
         Me.tpSort.SuspendLayout()
-        Me.gbSortFolder.SuspendLayout()
+        Me.gbOrder.SuspendLayout()
         Me.tpOverview.SuspendLayout()
         Me.ssStatusBar.SuspendLayout()
         Me.SuspendLayout()
         '
-        'btnView
+        'btnStressTest
         '
-        Me.btnView.Location = New System.Drawing.Point(572, 474)
-        Me.btnView.Name = StringResources.GetString22()
-        Me.btnView.Size = New System.Drawing.Size(75, 23)
-        Me.btnView.TabIndex = 0
-        Me.btnView.Text = StringResources.GetString23()
-        Me.btnView.UseVisualStyleBackColor = True
-        Me.btnView.Visible = False
-        AddHandler Me.btnView.Click, AddressOf Me.RunStressTest
+        Me.btnStressTest.Location = New System.Drawing.Point(572, 474)
+        Me.btnStressTest.Name = StringResources.GetString22()
+        Me.btnStressTest.Size = New System.Drawing.Size(75, 23)
+        Me.btnStressTest.TabIndex = 0
+        Me.btnStressTest.Text = StringResources.GetString23()
+        Me.btnStressTest.UseVisualStyleBackColor = True
+        Me.btnStressTest.Visible = False
+        AddHandler Me.btnStressTest.Click, AddressOf Me.RunStressTest
         '
         'tcMainArea
         '
@@ -99,18 +99,18 @@ Partial Class MainForm
         '
         Me.tpSort.Controls.Add(Me.lblDstCount)
         Me.tpSort.Controls.Add(Me.lblSrcCount)
-        Me.tpSort.Controls.Add(Me.btnSort)
-        Me.tpSort.Controls.Add(Me.gbSortFolder)
+        Me.tpSort.Controls.Add(Me.btnReload)
+        Me.tpSort.Controls.Add(Me.gbOrder)
         Me.tpSort.Controls.Add(Me.lblSorted)
         Me.tpSort.Controls.Add(Me.lblAll)
-        Me.tpSort.Controls.Add(Me.btnMoveBack)
-        Me.tpSort.Controls.Add(Me.btnMoveForward)
-        Me.tpSort.Controls.Add(Me.btnUnsort)
         Me.tpSort.Controls.Add(Me.btnMoveDown)
         Me.tpSort.Controls.Add(Me.btnMoveUp)
+        Me.tpSort.Controls.Add(Me.btnStart)
+        Me.tpSort.Controls.Add(Me.btnMoveLeft)
+        Me.tpSort.Controls.Add(Me.btnMoveRight)
         Me.tpSort.Controls.Add(Me.lbDst)
         Me.tpSort.Controls.Add(Me.lbSrc)
-        Me.tpSort.Controls.Add(Me.btnView)
+        Me.tpSort.Controls.Add(Me.btnStressTest)
         Me.tpSort.Location = New System.Drawing.Point(4, 22)
         Me.tpSort.Name = StringResources.GetString25()
         Me.tpSort.Padding = New System.Windows.Forms.Padding(3)
@@ -137,59 +137,59 @@ Partial Class MainForm
         Me.lblSrcCount.TabIndex = 18
         Me.lblSrcCount.Text = StringResources.GetString28()
         '
-        'btnSort
+        'btnReload
         '
-        Me.btnSort.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnSort.BackColor = System.Drawing.Color.Transparent
-        Me.btnSort.Location = New System.Drawing.Point(243, 465)
-        Me.btnSort.Name = StringResources.GetString30()
-        Me.btnSort.Size = New System.Drawing.Size(120, 40)
-        Me.btnSort.TabIndex = 17
-        Me.btnSort.Text = StringResources.GetString31()
-        Me.btnSort.UseVisualStyleBackColor = False
-        AddHandler Me.btnSort.Click, AddressOf Me.OnResetClick
+        Me.btnReload.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnReload.BackColor = System.Drawing.Color.Transparent
+        Me.btnReload.Location = New System.Drawing.Point(243, 465)
+        Me.btnReload.Name = StringResources.GetString30()
+        Me.btnReload.Size = New System.Drawing.Size(120, 40)
+        Me.btnReload.TabIndex = 17
+        Me.btnReload.Text = StringResources.GetString31()
+        Me.btnReload.UseVisualStyleBackColor = False
+        AddHandler Me.btnReload.Click, AddressOf Me.OnResetClick
         '
-        'gbSortFolder
+        'gbOrder
         '
-        Me.gbSortFolder.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.gbSortFolder.Controls.Add(Me.btnSortFolder)
-        Me.gbSortFolder.Controls.Add(Me.btnUnsortALL)
-        Me.gbSortFolder.Controls.Add(Me.cbRemoveGUID)
-        Me.gbSortFolder.Location = New System.Drawing.Point(413, 413)
-        Me.gbSortFolder.Name = StringResources.GetString32()
-        Me.gbSortFolder.Size = New System.Drawing.Size(360, 46)
-        Me.gbSortFolder.TabIndex = 16
-        Me.gbSortFolder.TabStop = False
-        Me.gbSortFolder.Text = StringResources.GetString33()
+        Me.gbOrder.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.gbOrder.Controls.Add(Me.btnSortDesc)
+        Me.gbOrder.Controls.Add(Me.btnSortAsc)
+        Me.gbOrder.Controls.Add(Me.cbGroupByKey)
+        Me.gbOrder.Location = New System.Drawing.Point(413, 413)
+        Me.gbOrder.Name = StringResources.GetString32()
+        Me.gbOrder.Size = New System.Drawing.Size(360, 46)
+        Me.gbOrder.TabIndex = 16
+        Me.gbOrder.TabStop = False
+        Me.gbOrder.Text = StringResources.GetString33()
         '
-        'btnSortFolder
+        'btnSortDesc
         '
-        Me.btnSortFolder.Location = New System.Drawing.Point(277, 15)
-        Me.btnSortFolder.Name = StringResources.GetString34()
-        Me.btnSortFolder.Size = New System.Drawing.Size(75, 23)
-        Me.btnSortFolder.TabIndex = 15
-        Me.btnSortFolder.Text = StringResources.GetString35()
-        Me.btnSortFolder.UseVisualStyleBackColor = True
-        AddHandler Me.btnSortFolder.Click, AddressOf Me.OnSortDescClick
+        Me.btnSortDesc.Location = New System.Drawing.Point(277, 15)
+        Me.btnSortDesc.Name = StringResources.GetString34()
+        Me.btnSortDesc.Size = New System.Drawing.Size(75, 23)
+        Me.btnSortDesc.TabIndex = 15
+        Me.btnSortDesc.Text = StringResources.GetString35()
+        Me.btnSortDesc.UseVisualStyleBackColor = True
+        AddHandler Me.btnSortDesc.Click, AddressOf Me.OnSortDescClick
         '
-        'btnUnsortALL
+        'btnSortAsc
         '
-        Me.btnUnsortALL.Location = New System.Drawing.Point(196, 15)
-        Me.btnUnsortALL.Name = StringResources.GetString36()
-        Me.btnUnsortALL.Size = New System.Drawing.Size(75, 23)
-        Me.btnUnsortALL.TabIndex = 10
-        Me.btnUnsortALL.Text = StringResources.GetString37()
-        Me.btnUnsortALL.UseVisualStyleBackColor = True
-        AddHandler Me.btnUnsortALL.Click, AddressOf Me.OnSortAscClick
+        Me.btnSortAsc.Location = New System.Drawing.Point(196, 15)
+        Me.btnSortAsc.Name = StringResources.GetString36()
+        Me.btnSortAsc.Size = New System.Drawing.Size(75, 23)
+        Me.btnSortAsc.TabIndex = 10
+        Me.btnSortAsc.Text = StringResources.GetString37()
+        Me.btnSortAsc.UseVisualStyleBackColor = True
+        AddHandler Me.btnSortAsc.Click, AddressOf Me.OnSortAscClick
         '
-        'cbRemoveGUID
+        'cbGroupByKey
         '
-        Me.cbRemoveGUID.Location = New System.Drawing.Point(10, 15)
-        Me.cbRemoveGUID.Name = StringResources.GetString38()
-        Me.cbRemoveGUID.Size = New System.Drawing.Size(104, 24)
-        Me.cbRemoveGUID.TabIndex = 9
-        Me.cbRemoveGUID.Text = StringResources.GetString39()
-        Me.cbRemoveGUID.UseVisualStyleBackColor = True
+        Me.cbGroupByKey.Location = New System.Drawing.Point(10, 15)
+        Me.cbGroupByKey.Name = StringResources.GetString38()
+        Me.cbGroupByKey.Size = New System.Drawing.Size(104, 24)
+        Me.cbGroupByKey.TabIndex = 9
+        Me.cbGroupByKey.Text = StringResources.GetString39()
+        Me.cbGroupByKey.UseVisualStyleBackColor = True
         '
         'lblSorted
         '
@@ -211,63 +211,63 @@ Partial Class MainForm
         Me.lblAll.Text = StringResources.GetString43()
         Me.lblAll.TextAlign = System.Drawing.ContentAlignment.BottomLeft
         '
-        'btnMoveBack
-        '
-        Me.btnMoveBack.Font = New System.Drawing.Font(StringResources.GetString44(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnMoveBack.Location = New System.Drawing.Point(368, 190)
-        Me.btnMoveBack.Name = StringResources.GetString45()
-        Me.btnMoveBack.Size = New System.Drawing.Size(40, 40)
-        Me.btnMoveBack.TabIndex = 12
-        Me.btnMoveBack.Text = StringResources.GetString46()
-        Me.btnMoveBack.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.btnMoveBack.UseVisualStyleBackColor = True
-        AddHandler Me.btnMoveBack.Click, AddressOf Me.OnMoveDownClick
-        '
-        'btnMoveForward
-        '
-        Me.btnMoveForward.Font = New System.Drawing.Font(StringResources.GetString44(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnMoveForward.Location = New System.Drawing.Point(368, 144)
-        Me.btnMoveForward.Name = StringResources.GetString47()
-        Me.btnMoveForward.Size = New System.Drawing.Size(40, 40)
-        Me.btnMoveForward.TabIndex = 11
-        Me.btnMoveForward.Text = StringResources.GetString48()
-        Me.btnMoveForward.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.btnMoveForward.UseVisualStyleBackColor = True
-        AddHandler Me.btnMoveForward.Click, AddressOf Me.OnMoveUpClick
-        '
-        'btnUnsort
-        '
-        Me.btnUnsort.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnUnsort.BackColor = System.Drawing.Color.LightSalmon
-        Me.btnUnsort.Location = New System.Drawing.Point(653, 465)
-        Me.btnUnsort.Name = StringResources.GetString49()
-        Me.btnUnsort.Size = New System.Drawing.Size(120, 40)
-        Me.btnUnsort.TabIndex = 7
-        Me.btnUnsort.Text = StringResources.GetString50()
-        Me.btnUnsort.UseVisualStyleBackColor = False
-        AddHandler Me.btnUnsort.Click, AddressOf Me.OnStartClick
-        '
         'btnMoveDown
         '
-        Me.btnMoveDown.Font = New System.Drawing.Font(StringResources.GetString13(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnMoveDown.Location = New System.Drawing.Point(368, 75)
-        Me.btnMoveDown.Name = StringResources.GetString51()
+        Me.btnMoveDown.Font = New System.Drawing.Font(StringResources.GetString44(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnMoveDown.Location = New System.Drawing.Point(368, 190)
+        Me.btnMoveDown.Name = StringResources.GetString45()
         Me.btnMoveDown.Size = New System.Drawing.Size(40, 40)
-        Me.btnMoveDown.TabIndex = 3
-        Me.btnMoveDown.Text = StringResources.GetString52()
+        Me.btnMoveDown.TabIndex = 12
+        Me.btnMoveDown.Text = StringResources.GetString46()
+        Me.btnMoveDown.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.btnMoveDown.UseVisualStyleBackColor = True
-        AddHandler Me.btnMoveDown.Click, AddressOf Me.OnMoveLeftClick
+        AddHandler Me.btnMoveDown.Click, AddressOf Me.OnMoveDownClick
         '
         'btnMoveUp
         '
-        Me.btnMoveUp.Font = New System.Drawing.Font(StringResources.GetString53(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnMoveUp.Location = New System.Drawing.Point(368, 29)
-        Me.btnMoveUp.Name = StringResources.GetString54()
+        Me.btnMoveUp.Font = New System.Drawing.Font(StringResources.GetString44(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnMoveUp.Location = New System.Drawing.Point(368, 144)
+        Me.btnMoveUp.Name = StringResources.GetString47()
         Me.btnMoveUp.Size = New System.Drawing.Size(40, 40)
-        Me.btnMoveUp.TabIndex = 2
-        Me.btnMoveUp.Text = StringResources.GetString55()
+        Me.btnMoveUp.TabIndex = 11
+        Me.btnMoveUp.Text = StringResources.GetString48()
+        Me.btnMoveUp.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.btnMoveUp.UseVisualStyleBackColor = True
-        AddHandler Me.btnMoveUp.Click, AddressOf Me.OnMoveRightClick
+        AddHandler Me.btnMoveUp.Click, AddressOf Me.OnMoveUpClick
+        '
+        'btnStart
+        '
+        Me.btnStart.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnStart.BackColor = System.Drawing.Color.LightSalmon
+        Me.btnStart.Location = New System.Drawing.Point(653, 465)
+        Me.btnStart.Name = StringResources.GetString49()
+        Me.btnStart.Size = New System.Drawing.Size(120, 40)
+        Me.btnStart.TabIndex = 7
+        Me.btnStart.Text = StringResources.GetString50()
+        Me.btnStart.UseVisualStyleBackColor = False
+        AddHandler Me.btnStart.Click, AddressOf Me.OnStartClick
+        '
+        'btnMoveLeft
+        '
+        Me.btnMoveLeft.Font = New System.Drawing.Font(StringResources.GetString13(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnMoveLeft.Location = New System.Drawing.Point(368, 75)
+        Me.btnMoveLeft.Name = StringResources.GetString51()
+        Me.btnMoveLeft.Size = New System.Drawing.Size(40, 40)
+        Me.btnMoveLeft.TabIndex = 3
+        Me.btnMoveLeft.Text = StringResources.GetString52()
+        Me.btnMoveLeft.UseVisualStyleBackColor = True
+        AddHandler Me.btnMoveLeft.Click, AddressOf Me.OnMoveLeftClick
+        '
+        'btnMoveRight
+        '
+        Me.btnMoveRight.Font = New System.Drawing.Font(StringResources.GetString53(), 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnMoveRight.Location = New System.Drawing.Point(368, 29)
+        Me.btnMoveRight.Name = StringResources.GetString54()
+        Me.btnMoveRight.Size = New System.Drawing.Size(40, 40)
+        Me.btnMoveRight.TabIndex = 2
+        Me.btnMoveRight.Text = StringResources.GetString55()
+        Me.btnMoveRight.UseVisualStyleBackColor = True
+        AddHandler Me.btnMoveRight.Click, AddressOf Me.OnMoveRightClick
         '
         'lbDst
         '
@@ -296,7 +296,7 @@ Partial Class MainForm
         '
         'tpOverview
         '
-        Me.tpOverview.Controls.Add(Me.btnShowReadme)
+        Me.tpOverview.Controls.Add(Me.btnMachineKey)
         Me.tpOverview.Controls.Add(Me.WebBrowser1)
         Me.tpOverview.Location = New System.Drawing.Point(4, 22)
         Me.tpOverview.Name = StringResources.GetString58()
@@ -306,17 +306,17 @@ Partial Class MainForm
         Me.tpOverview.Text = StringResources.GetString59()
         Me.tpOverview.UseVisualStyleBackColor = True
         '
-        'btnShowReadme
+        'btnMachineKey
         '
-        Me.btnShowReadme.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnShowReadme.BackColor = System.Drawing.Color.Transparent
-        Me.btnShowReadme.Location = New System.Drawing.Point(650, 465)
-        Me.btnShowReadme.Name = StringResources.GetString60()
-        Me.btnShowReadme.Size = New System.Drawing.Size(120, 40)
-        Me.btnShowReadme.TabIndex = 18
-        Me.btnShowReadme.Text = StringResources.GetString61()
-        Me.btnShowReadme.UseVisualStyleBackColor = False
-        AddHandler Me.btnShowReadme.Click, AddressOf Me.OnOptionsClick
+        Me.btnMachineKey.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnMachineKey.BackColor = System.Drawing.Color.Transparent
+        Me.btnMachineKey.Location = New System.Drawing.Point(650, 465)
+        Me.btnMachineKey.Name = StringResources.GetString60()
+        Me.btnMachineKey.Size = New System.Drawing.Size(120, 40)
+        Me.btnMachineKey.TabIndex = 18
+        Me.btnMachineKey.Text = StringResources.GetString61()
+        Me.btnMachineKey.UseVisualStyleBackColor = False
+        AddHandler Me.btnMachineKey.Click, AddressOf Me.OnMachineKeyClick
         '
         'WebBrowser1
         '
@@ -369,7 +369,7 @@ Partial Class MainForm
         AddHandler Me.Shown, AddressOf Me.OnShown
         Me.tcMainArea.ResumeLayout(False)
         Me.tpSort.ResumeLayout(False)
-        Me.gbSortFolder.ResumeLayout(False)
+        Me.gbOrder.ResumeLayout(False)
         Me.tpOverview.ResumeLayout(False)
         Me.ssStatusBar.ResumeLayout(False)
         Me.ssStatusBar.PerformLayout()

@@ -69,12 +69,12 @@ Public Class MainForm
 
 
     Public Sub OnMoveRightClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.TransferToRight(cbRemoveGUID.Checked)
+        Me.TransferToRight(cbGroupByKey.Checked)
         Me.UpdateCounts()
     End Sub
 
     Public Sub OnMoveLeftClick(ByVal sender As Object, ByVal e As EventArgs)
-        Me.TransferToLeft(cbRemoveGUID.Checked)
+        Me.TransferToLeft(cbGroupByKey.Checked)
         Me.UpdateCounts()
     End Sub
 
@@ -264,11 +264,11 @@ Public Class MainForm
     End Sub
 
     Public Sub OnMoveUpClick(ByVal sender As Object, ByVal e As EventArgs)
-        Me.MoveSelectedUp(cbRemoveGUID.Checked)
+        Me.MoveSelectedUp(cbGroupByKey.Checked)
     End Sub
 
     Public Sub OnMoveDownClick(ByVal sender As Object, ByVal e As EventArgs)
-        Me.MoveSelectedDown(cbRemoveGUID.Checked)
+        Me.MoveSelectedDown(cbGroupByKey.Checked)
     End Sub
 
     Public Sub OnResetClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -351,8 +351,8 @@ Public Class MainForm
     Public Sub OnStartClick(ByVal sender As Object, ByVal e As EventArgs)
         ' Start and reload stay disabled until OnWorkerCompleted, because RunWorkerAsync throws
         ' while the worker is busy.
-        btnUnsort.Enabled = False
-        btnSort.Enabled = False
+        btnStart.Enabled = False
+        btnReload.Enabled = False
         Me.CenterOver(progressForm)
         ' This is reset before showing so the previous run's value does not appear.
         progressForm._progressBar.Value = 0
@@ -372,8 +372,8 @@ Public Class MainForm
 
     Public Sub OnWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
 
-        btnUnsort.Enabled = True
-        btnSort.Enabled = True
+        btnStart.Enabled = True
+        btnReload.Enabled = True
         progressForm.Hide()
         progressForm._statusLabel.Text = StringResources.GetString81()
         If e.[Error] IsNot Nothing Then
@@ -406,7 +406,7 @@ Public Class MainForm
         End Try
     End Sub
 
-    Public Sub OnOptionsClick(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub OnMachineKeyClick(ByVal sender As Object, ByVal e As EventArgs)
         copyForm.ShowDialog(Me)
     End Sub
 

@@ -51,7 +51,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString22() As String
-            Return "btnView"
+            Return "btnStressTest"
         End Function
 
         Public Shared Function GetString23() As String
@@ -83,7 +83,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString30() As String
-            Return "btnSort"
+            Return "btnReload"
         End Function
 
         Public Shared Function GetString31() As String
@@ -91,7 +91,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString32() As String
-            Return "gbSortFolder"
+            Return "gbOrder"
         End Function
 
         Public Shared Function GetString33() As String
@@ -99,7 +99,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString34() As String
-            Return "btnSortFolder"
+            Return "btnSortDesc"
         End Function
 
         Public Shared Function GetString35() As String
@@ -107,7 +107,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString36() As String
-            Return "btnUnsortALL"
+            Return "btnSortAsc"
         End Function
 
         Public Shared Function GetString37() As String
@@ -115,7 +115,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString38() As String
-            Return "cbRemoveGUID"
+            Return "cbGroupByKey"
         End Function
 
         Public Shared Function GetString39() As String
@@ -143,7 +143,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString45() As String
-            Return "btnMoveBack"
+            Return "btnMoveDown"
         End Function
 
         Public Shared Function GetString46() As String
@@ -151,7 +151,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString47() As String
-            Return "btnMoveForward"
+            Return "btnMoveUp"
         End Function
 
         Public Shared Function GetString48() As String
@@ -159,7 +159,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString49() As String
-            Return "btnUnsort"
+            Return "btnStart"
         End Function
 
         Public Shared Function GetString50() As String
@@ -167,7 +167,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString51() As String
-            Return "btnMoveDown"
+            Return "btnMoveLeft"
         End Function
 
         Public Shared Function GetString52() As String
@@ -179,7 +179,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString54() As String
-            Return "btnMoveUp"
+            Return "btnMoveRight"
         End Function
 
         Public Shared Function GetString55() As String
@@ -203,7 +203,7 @@ Namespace Localization
         End Function
 
         Public Shared Function GetString60() As String
-            Return "btnShowReadme"
+            Return "btnMachineKey"
         End Function
 
         Public Shared Function GetString61() As String
