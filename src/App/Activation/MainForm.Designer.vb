@@ -366,7 +366,7 @@ Partial Class MainForm
         Me.MinimumSize = New System.Drawing.Size(800, 600)
         Me.Name = StringResources.GetString66()
         Me.Text = StringResources.GetString67()
-        AddHandler Me.Shown, AddressOf Me.OnShown
+        AddHandler Me.Shown, AddressOf Me.OnFormShown
         Me.tcMainArea.ResumeLayout(False)
         Me.tpSort.ResumeLayout(False)
         Me.gbOrder.ResumeLayout(False)

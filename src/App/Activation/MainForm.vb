@@ -419,7 +419,7 @@ Public Class MainForm
 
     End Sub
 
-    Public Sub OnShown(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub OnFormShown(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim runner As New ComAutomationRunner
         Try
             runner.Start()
