@@ -15,10 +15,9 @@ Namespace App.Activation
             Dim numX, numY As Integer
             If keyX = keyY AndAlso Integer.TryParse(MainForm.ExtractFallbackKey(x), numX) AndAlso Integer.TryParse(MainForm.ExtractFallbackKey(y), numY) Then
 
-                Dim expected = True
-                If expected = (numX < numY) Then Return -1
-                If expected = (numX = numY) Then Return 0
-                If expected = (numX > numY) Then Return 1
+                If numX < numY Then Return -1
+                If numX = numY Then Return 0
+                If numX > numY Then Return 1
 
             End If
 
@@ -534,7 +533,7 @@ Namespace App.Activation
             Try
 
                 'force release regardless of the reference count 
-                Dim count As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(comObject)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(comObject)
 
             Catch
 
