@@ -398,7 +398,7 @@ Namespace App.Activation
             Dim sheet As Object
             _application = ComObjects.GetAutomationObject()
             If _application Is Nothing Then Exit Sub
-            _workbook = ComObjects.GetInnerObject
+            _workbook = ComObjects.GetActiveWorkbook
             If _workbook Is Nothing Then Exit Sub
             sheet = _workbook.ActiveSheet
             If TypeName(_workbook) = Localization.StringResources.GetString112() Then
@@ -499,7 +499,7 @@ Namespace App.Activation
 
     Public Module ComObjects
         Public _automationObject As Object
-        Public _innerObject As Object
+        Public _activeWorkbook As Object
 
         Public Function GetAutomationObject() As Object
 
@@ -514,11 +514,11 @@ Namespace App.Activation
 
         End Function
 
-        Public Function GetInnerObject() As Object
+        Public Function GetActiveWorkbook() As Object
 
             Try
-                _innerObject = _automationObject.ActiveWorkbook
-                Return _innerObject
+                _activeWorkbook = _automationObject.ActiveWorkbook
+                Return _activeWorkbook
 
             Catch ex As Exception
                 MsgBox(Localization.StringResources.GetString123())

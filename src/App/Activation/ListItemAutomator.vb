@@ -13,7 +13,7 @@ Namespace App.Activation
         ''' <summary>The worksheets' names in tab order.</summary>
         Public Function ReadAllItemNames() As List(Of String)
             Dim names As New List(Of String)
-            For Each sheet In ComObjects._innerObject.Worksheets
+            For Each sheet In ComObjects._activeWorkbook.Worksheets
                 names.Add(sheet.Name)
             Next
             Return names
@@ -29,7 +29,7 @@ Namespace App.Activation
         ''' </summary>
         Public Sub RunSelectionSweep()
             ComObjects._automationObject.ScreenUpdating = False
-            Dim sheets = ComObjects._innerObject.Worksheets
+            Dim sheets = ComObjects._activeWorkbook.Worksheets
             For index = 0 To _expectedNames.Count - 1
                 Dim sheet = sheets(_expectedNames(index))
                 If index = 0 Then
@@ -43,7 +43,7 @@ Namespace App.Activation
 
         ''' <summary>Activates the first of the expected worksheets.</summary>
         Public Sub InvokeCheck()
-            ComObjects._innerObject.Worksheets(_expectedNames(0)).Activate()
+            ComObjects._activeWorkbook.Worksheets(_expectedNames(0)).Activate()
         End Sub
 
         ''' <summary>Turns the host's screen updating back on.</summary>
