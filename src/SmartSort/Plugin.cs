@@ -362,10 +362,10 @@ namespace SmartSort
         {
             // Matches lowercased substrings anywhere in the name, testing tier 0 before the
             // broader mushroom check for tier 1. A null name falls to tier 2.
-            string names = item.name != null ? item.name.ToLowerInvariant() : string.Empty;
-            if (names.Contains("rgb") || names.Contains("rbg") || names.Contains("gulpon"))
+            string name = item.name != null ? item.name.ToLowerInvariant() : string.Empty;
+            if (name.Contains("rgb") || name.Contains("rbg") || name.Contains("gulpon"))
                 return 0;
-            if (names.Contains("shroom") || names.Contains("mushroom"))
+            if (name.Contains("shroom") || name.Contains("mushroom"))
                 return 1;
             return 2;
         }

@@ -52,8 +52,7 @@ namespace SmartSort
         private static void Save()
         {
             // Keys are written in the set's enumeration order, not sorted.
-            string[] arr = new List<string>(Locked).ToArray();
-            Plugin.LockedSlots.Value = string.Join(",", arr);
+            Plugin.LockedSlots.Value = string.Join(",", Locked);
             Plugin.Instance?.Config.Save();
         }
 
@@ -175,20 +174,20 @@ namespace SmartSort
             else
             {
                 // Inventory closed: draw over the hotbar's HUD cells, using the backing cells for the lock state
-                Hotbar hb = Hotbar.Instance;
+                Hotbar hotbar = Hotbar.Instance;
                 // HUD cells are the visible hotbar, and the backing cells are the ones IsLocked
                 // can key. Index i of one pairs with index i of the other, up to the shorter
                 // length.
-                InventoryCell[] hv = hb != null ? HotbarAccess.HudCells(hb) : null;
-                InventoryCell[] og = hb != null ? HotbarAccess.Cells(hb) : null;
-                if (hv == null || og == null)
+                InventoryCell[] hudCells = hotbar != null ? HotbarAccess.HudCells(hotbar) : null;
+                InventoryCell[] backingCells = hotbar != null ? HotbarAccess.Cells(hotbar) : null;
+                if (hudCells == null || backingCells == null)
                 {
                     return;
                 }
-                int n = Math.Min(hv.Length, og.Length);
+                int n = Math.Min(hudCells.Length, backingCells.Length);
                 for (int i = 0; i < n; i++)
                 {
-                    if (IsLocked(og[i]) && UiHelpers.TryGetScreenRect(hv[i], out Rect r))
+                    if (IsLocked(backingCells[i]) && UiHelpers.TryGetScreenRect(hudCells[i], out Rect r))
                     {
                         DrawIcon(r);
                     }
